@@ -481,7 +481,7 @@ Public Class F_XLSAccount
     Public Sub CarregaParametros()
         ' app_path is captured when the form is created, so CurrentDirectory may differ from it by
         ' the time this runs.
-        If File.Exists(System.Environment.CurrentDirectory & "\Config.ini") Then
+        If File.Exists(System.Environment.CurrentDirectory & "\config.ini") Then
             TB_SQL_INSTANCE.Text = Common.LoadParameters("SQLINSTANCE", "", "\", "config.ini", False, app_path)
             TB_SQL_DATABASE.Text = Common.LoadParameters("SQLDB", "", "\", "config.ini", False, app_path)
             TB_SQL_USERNAME.Text = Common.LoadParameters("SQLUSERNAME", "", "\", "config.ini", False, app_path)
