@@ -1,0 +1,23 @@
+''' <summary>
+''' Message boxes are modal: while an action runs, a timer on its thread answers each one with
+''' the given button and keeps its text.
+''' </summary>
+Public Module Dialogs
+    Public Function Answer(action As Action, Optional reply As DialogResult = DialogResult.OK) As List(Of String)
+        Dim texts As New List(Of String)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+                                       texts.Add(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+                                       box.DialogResult = reply
+                                   Next
+                               End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Dispose()
+        End Try
+        Return texts
+    End Function
+End Module
