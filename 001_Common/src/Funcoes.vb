@@ -76,7 +76,7 @@ Public Class Funcoes
             cmdprocess.StartInfo = startinfo
             cmdprocess.Start()
         Catch ex As Exception
-            Messages("Error in function Read_Registry:  " & ex.Message, "E")
+            Messages("Error in function RunCommandCom:  " & ex.Message, "E")
 
         End Try
 
@@ -130,7 +130,7 @@ Public Class Funcoes
                             result = Partes(1)
                             linha = s1.ReadLine
                             If linha IsNot Nothing Then
-                                While linha.Contains("§") = False And s1.EndOfStream = False
+                                While linha IsNot Nothing AndAlso linha.Contains("§") = False
                                     result += vbNewLine & linha
                                     linha = s1.ReadLine
                                 End While
@@ -182,7 +182,7 @@ Public Class Funcoes
             Dim linha As String = ""
             linha = s1.ReadLine
 
-            While s1.EndOfStream = False
+            While linha IsNot Nothing
                 If linha.Length = 0 Then
                     linha = s1.ReadLine
                     Continue While
@@ -196,7 +196,7 @@ Public Class Funcoes
                 If param.ToUpper = Partes(0).ToUpper Then
                     result = Partes(1)
                     linha = s1.ReadLine
-                    While linha.Contains("=") = False And s1.EndOfStream = False
+                    While linha IsNot Nothing AndAlso linha.Contains("=") = False
                         result += linha
                         linha = s1.ReadLine
                     End While
@@ -291,7 +291,7 @@ Public Class Funcoes
             End If
 
         Catch ex As Exception
-            Messages("Error in function rot13:  " & ex.Message, "E")
+            Messages("Error in function IsValidLicense:  " & ex.Message, "E")
         End Try
         Return result
 
