@@ -55,7 +55,7 @@ Public Class Workbook
 
     Public ReadOnly Property Worksheets As Sheets
         Get
-            Return New Sheets(book)
+            Return Sheets
         End Get
     End Property
 
@@ -65,18 +65,20 @@ Public Class Workbook
     ''' </summary>
     Public Sub SaveAs(Filename As Object, FileFormat As Object, Password As Object, WriteResPassword As Object, ReadOnlyRecommended As Object, CreateBackup As Object, AccessMode As XlSaveAsAccessMode, ConflictResolution As Object, AddToMru As Object, TextCodepage As Object, TextVisualLayout As Object, Local As Object)
         path = Filename
-        Using stream As New FileStream(path, FileMode.Create)
-            book.Write(stream)
-        End Using
+        Save()
     End Sub
 
     Public Sub Close(Optional SaveChanges As Object = Nothing, Optional Filename As Object = Nothing, Optional RouteWorkbook As Object = Nothing)
         If TypeOf SaveChanges Is Boolean AndAlso SaveChanges AndAlso path IsNot Nothing Then
-            Using stream As New FileStream(path, FileMode.Create)
-                book.Write(stream)
-            End Using
+            Save()
         End If
         book.Close()
+    End Sub
+
+    Private Sub Save()
+        Using stream As New FileStream(path, FileMode.Create)
+            book.Write(stream)
+        End Using
     End Sub
 End Class
 
