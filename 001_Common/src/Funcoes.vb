@@ -10,18 +10,19 @@ Public Class Funcoes
             If Not System.Diagnostics.EventLog.SourceExists(Origem) Then
                 System.Diagnostics.EventLog.CreateEventSource(Origem, key)
             End If
-            Dim appLog As New System.Diagnostics.EventLog()
-            appLog.Source = Origem
-            Dim elevent As EventLogEntryType = Nothing
-            Select Case tipo
-                Case "I"
-                    elevent = EventLogEntryType.Information
-                Case "E"
-                    elevent = EventLogEntryType.Error
-                Case "A"
-                    elevent = EventLogEntryType.Warning
-            End Select
-            appLog.WriteEntry(Msg, elevent, eventid)
+            Using appLog As New System.Diagnostics.EventLog()
+                appLog.Source = Origem
+                Dim elevent As EventLogEntryType = Nothing
+                Select Case tipo
+                    Case "I"
+                        elevent = EventLogEntryType.Information
+                    Case "E"
+                        elevent = EventLogEntryType.Error
+                    Case "A"
+                        elevent = EventLogEntryType.Warning
+                End Select
+                appLog.WriteEntry(Msg, elevent, eventid)
+            End Using
         Catch ex As Exception
             Messages("Error in function SaveEventViewer:  " & ex.Message, "E")
         End Try
@@ -111,40 +112,43 @@ Public Class Funcoes
                 Directory.CreateDirectory(app_path & pasta)
             End If
             If File.Exists(app_path & pasta & ficheiro) Then
-                Dim s1 As New System.IO.StreamReader(app_path & pasta & ficheiro)
-                Dim linha As String = ""
+                Using s1 As New System.IO.StreamReader(app_path & pasta & ficheiro)
+                    Dim linha As String = ""
+                    Dim seguinte As String = Nothing
 
-                While s1.EndOfStream = False
-                    linha = s1.ReadLine
-                    If linha.Length = 0 Then
-                        Continue While
-                    End If
-                    If linha(0) = "[" Then
-                        Continue While
-                    End If
+                    While s1.EndOfStream = False OrElse seguinte IsNot Nothing
+                        linha = If(seguinte, s1.ReadLine)
+                        seguinte = Nothing
+                        If linha.Length = 0 Then
+                            Continue While
+                        End If
+                        If linha(0) = "[" Then
+                            Continue While
+                        End If
 
-                    Dim Partes() As String = linha.Split("§")
-                    If param.ToUpper = Partes(0).ToUpper Then
+                        Dim Partes() As String = linha.Split("§")
+                        If param.ToUpper = Partes(0).ToUpper Then
 
-                        If multiplaslinhas Then
-                            result = Partes(1)
-                            linha = s1.ReadLine
-                            If linha IsNot Nothing Then
-                                While linha IsNot Nothing AndAlso linha.Contains("§") = False
-                                    result += vbNewLine & linha
+                            If multiplaslinhas Then
+                                result = Partes(1)
+                                linha = s1.ReadLine
+                                If linha IsNot Nothing Then
+                                    While linha IsNot Nothing AndAlso linha.Contains("§") = False
+                                        result += vbNewLine & linha
+                                        linha = s1.ReadLine
+                                    End While
+                                End If
+                                seguinte = linha
+                            Else
+                                result = Partes(1)
+                                While linha.Contains("§") = False And s1.EndOfStream = False
                                     linha = s1.ReadLine
+                                    result += vbNewLine & linha
                                 End While
                             End If
-                        Else
-                            result = Partes(1)
-                            While linha.Contains("§") = False And s1.EndOfStream = False
-                                linha = s1.ReadLine
-                                result += vbNewLine & linha
-                            End While
                         End If
-                    End If
-                End While
-                s1.Close()
+                    End While
+                End Using
             End If
 
             If result = "" Then
@@ -178,32 +182,33 @@ Public Class Funcoes
             Directory.CreateDirectory(app_path & pasta)
         End If
         If File.Exists(app_path & pasta & ficheiro) Then
-            Dim s1 As New System.IO.StreamReader(app_path & pasta & ficheiro)
-            Dim linha As String = ""
-            linha = s1.ReadLine
-
-            While linha IsNot Nothing
-                If linha.Length = 0 Then
-                    linha = s1.ReadLine
-                    Continue While
-                End If
-                If linha(0) = "[" Then
-                    linha = s1.ReadLine
-                    Continue While
-                End If
-
-                Dim Partes() As String = linha.Split("=")
-                If param.ToUpper = Partes(0).ToUpper Then
-                    result = Partes(1)
-                    linha = s1.ReadLine
-                    While linha IsNot Nothing AndAlso linha.Contains("=") = False
-                        result += linha
-                        linha = s1.ReadLine
-                    End While
-                End If
+            Using s1 As New System.IO.StreamReader(app_path & pasta & ficheiro)
+                Dim linha As String = ""
                 linha = s1.ReadLine
-            End While
-            s1.Close()
+
+                While linha IsNot Nothing
+                    If linha.Length = 0 Then
+                        linha = s1.ReadLine
+                        Continue While
+                    End If
+                    If linha(0) = "[" Then
+                        linha = s1.ReadLine
+                        Continue While
+                    End If
+
+                    Dim Partes() As String = linha.Split("=")
+                    If param.ToUpper = Partes(0).ToUpper Then
+                        result = Partes(1)
+                        linha = s1.ReadLine
+                        While linha IsNot Nothing AndAlso linha.Contains("=") = False
+                            result += linha
+                            linha = s1.ReadLine
+                        End While
+                    Else
+                        linha = s1.ReadLine
+                    End If
+                End While
+            End Using
         End If
 
         If result = "" Then
@@ -504,11 +509,13 @@ Public Class Funcoes
             Dim HTMLdoc As Document = New Document(PageSize.A4, 10.0F, 10.0F, 10.0F, 0.0F)
             Dim htmlWorker As New iTextSharp.text.html.simpleparser.HTMLWorker(HTMLdoc)
             Dim input1 As TextReader = New StringReader(html)
-            PdfWriter.GetInstance(HTMLdoc, New FileStream(arquivoPDF, FileMode.Create))
-            HTMLdoc.Open()
-            htmlWorker.Parse(input1)
-            HTMLdoc.Close()
-            HTMLdoc.Dispose()
+            Using pdf As New FileStream(arquivoPDF, FileMode.Create)
+                PdfWriter.GetInstance(HTMLdoc, pdf)
+                HTMLdoc.Open()
+                htmlWorker.Parse(input1)
+                HTMLdoc.Close()
+                HTMLdoc.Dispose()
+            End Using
             result = 1
         Catch ex As Exception
             Messages("Error in function Html2Pdf:  " & ex.Message, "E")
@@ -525,14 +532,16 @@ Public Class Funcoes
             Dim HTMLdoc As Document = New Document(PageSize.A4, 10.0F, 10.0F, 10.0F, 0.0F)
             Dim htmlWorker As New iTextSharp.text.html.simpleparser.HTMLWorker(HTMLdoc)
             If nPaginas > 0 Then
-                PdfWriter.GetInstance(HTMLdoc, New FileStream(arquivoPDF, FileMode.Create))
-                HTMLdoc.Open()
-                For nP As Integer = 0 To nPaginas - 1
-                    Dim input1 As TextReader = New StringReader(html(nP))
-                    htmlWorker.Parse(input1)
-                Next
-                HTMLdoc.Close()
-                HTMLdoc.Dispose()
+                Using pdf As New FileStream(arquivoPDF, FileMode.Create)
+                    PdfWriter.GetInstance(HTMLdoc, pdf)
+                    HTMLdoc.Open()
+                    For nP As Integer = 0 To nPaginas - 1
+                        Dim input1 As TextReader = New StringReader(html(nP))
+                        htmlWorker.Parse(input1)
+                    Next
+                    HTMLdoc.Close()
+                    HTMLdoc.Dispose()
+                End Using
             End If
             result = 1
         Catch ex As Exception

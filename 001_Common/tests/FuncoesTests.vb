@@ -20,6 +20,8 @@ Public Class FuncoesTests
         Assert.Equal("linha 1", funcoes.LoadParameters("NOTA", "", "\conf\", "app.ini", False, folder))
         Assert.Equal("linha 1" & vbNewLine & "linha 2", funcoes.LoadParameters("NOTA", "", "\conf\", "app.ini", True, folder))
         Assert.Equal("linha 3" & vbNewLine & "linha 4", funcoes.LoadParameters("FIM", "", "\conf\", "app.ini", True, folder))
+        funcoes.SaveParameters("NOTA§velha|linha|NOTA§nova", "\conf\", "repetida.ini", folder)
+        Assert.Equal("nova", funcoes.LoadParameters("NOTA", "", "\conf\", "repetida.ini", True, folder))
         Assert.Equal("defeito", funcoes.LoadParameters("GERAL", "defeito", "\conf\", "app.ini", False, folder))
         Assert.Equal("defeito", funcoes.LoadParameters("NOME", "defeito", "\conf\", "outro.ini", False, folder))
         Assert.StartsWith("[GERAL]" & Environment.NewLine & "NOME§Empresa", funcoes.LoadTextFx("\conf\", "app.ini", folder))
@@ -32,6 +34,8 @@ Public Class FuncoesTests
         Assert.Equal("<h1>Titulo</h1>", funcoes.LoadParametersHTML("cabecalho", "", "\", "html.ini", folder))
         Assert.Equal("<p>fim</p>", funcoes.LoadParametersHTML("RODAPE", "", "\", "html.ini", folder))
         Assert.Equal("nada", funcoes.LoadParametersHTML("CORPO", "nada", "\", "html.ini", folder))
+        File.WriteAllLines(Path.Combine(folder, "repetida.ini"), {"CORPO=<p>velho</p>", "CORPO=<p>novo</p>"})
+        Assert.Equal("<p>novo</p>", funcoes.LoadParametersHTML("CORPO", "", "\", "repetida.ini", folder))
     End Sub
 
     <Fact>
