@@ -10,7 +10,7 @@ Imports System.Data.SqlClient
 ''' </summary>
 Public Class F_XLSAccount
     ''' <summary>
-    ''' One Excel instance serves the whole form and is released when the form closes.
+    ''' One Excel instance serves the whole form; it quits and is released when the form closes.
     ''' </summary>
     Public xlApp As New Excel.ApplicationClass
     Public Common As New Common.Funcoes
@@ -151,187 +151,192 @@ Public Class F_XLSAccount
                             ' runs within the same second write to the same file and only the last
                             ' one survives.
                             file = My.Computer.FileSystem.OpenTextFileWriter(TB_FolderNameTXT.Text & "\" & Now.ToString("yyyyMMdd_HHmmss") & ".txt", False, enc)
-                            ' The import file begins with this marker and four empty lines before
-                            ' the entry lines.
-                            file.WriteLine("CBLLP09.00")
-                            file.WriteLine("")
-                            file.WriteLine("")
-                            file.WriteLine("")
-                            file.WriteLine("")
-                            Dim newnumerador As Integer = 0
-                            For i = 1 To xlRange.Rows.Count()
-                                ' Without a valid licence only rows 2 to 4, the first three data
-                                ' rows, are written, but the loop still runs over every used row.
-                                If Passou_Num_Limite Or (Not Passou_Num_Limite And i <= 4) Then
-                                    ' Row 1 holds the headers written by the model sheet. Moving i
-                                    ' to 2 skips it, and it also makes the offset check at i = 2
-                                    ' run on the first data row.
-                                    If i = 1 Then
-                                        i = 2
-                                    End If
-                                    ' Columns past 9 are read but ignored. The variables are
-                                    ' declared outside the row loop, so a row with fewer used
-                                    ' columns keeps the previous row's values for the rest.
-                                    For j = 1 To xlRange.Columns.Count()
-                                        ' Cells is relative to UsedRange, so if the sheet's used
-                                        ' area does not start at cell A1, every row and column
-                                        ' shifts.
-                                        Dim celula As Excel.Range = xlRange.Cells(i, j)
-                                        Select Case j
-                                            Case 1
-                                                If IsDate(celula.Value) Then
-                                                    DataDoc = celula.Value
-                                                    ' The format is ddMMyyyy: day 5 of month 3 gives
-                                                    ' "0503" followed by the four-digit year.
-                                                    cclpLocal = DataDoc.Day.ToString.PadLeft(2, "0") & DataDoc.Month.ToString.PadLeft(2, "0") & DataDoc.Year.ToString.PadLeft(4, "0")
-                                                    cLoadDssDataDocFin = DataDoc.Day.ToString.PadLeft(2, "0") & DataDoc.Month.ToString.PadLeft(2, "0") & DataDoc.Year.ToString.PadLeft(4, "0")
-                                                    cPeriodoImputPF = DataDoc.Day.ToString.PadLeft(2, "0") & DataDoc.Month.ToString.PadLeft(2, "0") & DataDoc.Year.ToString.PadLeft(4, "0")
-                                                    cDataFactPF = DataDoc.Day.ToString.PadLeft(2, "0") & DataDoc.Month.ToString.PadLeft(2, "0") & DataDoc.Year.ToString.PadLeft(4, "0")
-                                                    ' The year is also the ano sent to the document
-                                                    ' counter query, and the month is written as the
-                                                    ' record's two-digit SubNum.
-                                                    PeriodoSaProc = DataDoc.Year.ToString.PadLeft(4, "0")
-                                                    SubNum = DataDoc.Month.ToString.PadLeft(2, "0")
-                                                Else
-                                                    DataDoc = ""
-                                                End If
-                                            Case 2
-                                                Conta = celula.Value
-                                            Case 3
-                                                Diario = celula.Value
-                                            Case 4
-                                                NumDiario = CInt(celula.Value)
-                                            Case 5
-                                                Documento = celula.Value
-                                            Case 6
-                                                NumDoc = CInt(celula.Value)
-                                            Case 7
-                                                Descricao = celula.Value
-                                            Case 8
-                                                cdecValor = CDbl(celula.Value)
-                                            Case 9
-                                                cstrNatureza = celula.Value
-                                        End Select
-                                    Next
-                                    If i = 2 And IsNumeric(NumDoc) And CB_RecalculaNumerador.Checked Then
-                                        ' Items have the form "codigo § idnome", so element 0 is
-                                        ' the company code with a trailing space.
-                                        Dim cParam As Array = CB_Empresas.SelectedItem.Split("§")
-                                        ' The offset is taken from the first data row and then
-                                        ' added to every row's number, so the gaps between
-                                        ' documents are kept. Example: a sheet number of 1 and an
-                                        ' ERP counter of 57 give an offset of 57, so rows numbered
-                                        ' 1 and 2 are written as 58 and 59.
-                                        newnumerador = daproximonumerodocumento(cParam(0), PeriodoSaProc, Documento) - NumDoc + 1
-                                    End If
-                                    ' newnumerador stays 0 when renumbering is off, so the sheet's
-                                    ' numbers are written unchanged.
-                                    NumDoc = NumDoc + newnumerador
+                            Try
+                                ' The import file begins with this marker and four empty lines before
+                                ' the entry lines.
+                                file.WriteLine("CBLLP09.00")
+                                file.WriteLine("")
+                                file.WriteLine("")
+                                file.WriteLine("")
+                                file.WriteLine("")
+                                Dim newnumerador As Integer = 0
+                                For i = 1 To xlRange.Rows.Count()
+                                    ' Without a valid licence only rows 2 to 4, the first three data
+                                    ' rows, are written, but the loop still runs over every used row.
+                                    If Passou_Num_Limite Or (Not Passou_Num_Limite And i <= 4) Then
+                                        ' Row 1 holds the headers written by the model sheet and is
+                                        ' skipped, so the offset check at i = 2 runs on the first data
+                                        ' row.
+                                        If i = 1 Then
+                                            Continue For
+                                        End If
+                                        ' Columns past 9 are read but ignored. The variables are
+                                        ' declared outside the row loop, so a row with fewer used
+                                        ' columns keeps the previous row's values for the rest.
+                                        For j = 1 To xlRange.Columns.Count()
+                                            ' Cells is relative to UsedRange, so if the sheet's used
+                                            ' area does not start at cell A1, every row and column
+                                            ' shifts.
+                                            Dim celula As Excel.Range = xlRange.Cells(i, j)
+                                            Select Case j
+                                                Case 1
+                                                    If IsDate(celula.Value) Then
+                                                        DataDoc = celula.Value
+                                                        ' The format is ddMMyyyy: day 5 of month 3 gives
+                                                        ' "0503" followed by the four-digit year.
+                                                        cclpLocal = DataDoc.Day.ToString.PadLeft(2, "0") & DataDoc.Month.ToString.PadLeft(2, "0") & DataDoc.Year.ToString.PadLeft(4, "0")
+                                                        cLoadDssDataDocFin = DataDoc.Day.ToString.PadLeft(2, "0") & DataDoc.Month.ToString.PadLeft(2, "0") & DataDoc.Year.ToString.PadLeft(4, "0")
+                                                        cPeriodoImputPF = DataDoc.Day.ToString.PadLeft(2, "0") & DataDoc.Month.ToString.PadLeft(2, "0") & DataDoc.Year.ToString.PadLeft(4, "0")
+                                                        cDataFactPF = DataDoc.Day.ToString.PadLeft(2, "0") & DataDoc.Month.ToString.PadLeft(2, "0") & DataDoc.Year.ToString.PadLeft(4, "0")
+                                                        ' The year is also the ano sent to the document
+                                                        ' counter query, and the month is written as the
+                                                        ' record's two-digit SubNum.
+                                                        PeriodoSaProc = DataDoc.Year.ToString.PadLeft(4, "0")
+                                                        SubNum = DataDoc.Month.ToString.PadLeft(2, "0")
+                                                    Else
+                                                        DataDoc = Nothing
+                                                    End If
+                                                Case 2
+                                                    Conta = If(celula.Value, "")
+                                                Case 3
+                                                    Diario = If(celula.Value, "")
+                                                Case 4
+                                                    NumDiario = CInt(celula.Value)
+                                                Case 5
+                                                    Documento = If(celula.Value, "")
+                                                Case 6
+                                                    NumDoc = CInt(celula.Value)
+                                                Case 7
+                                                    Descricao = If(celula.Value, "")
+                                                Case 8
+                                                    cdecValor = CDbl(celula.Value)
+                                                Case 9
+                                                    cstrNatureza = If(celula.Value, "")
+                                            End Select
+                                        Next
+                                        If i = 2 And IsNumeric(NumDoc) And CB_RecalculaNumerador.Checked Then
+                                            ' Items have the form "codigo § idnome", so element 0 is
+                                            ' the company code with a trailing space.
+                                            Dim cParam As Array = CB_Empresas.SelectedItem.Split("§")
+                                            ' The offset is taken from the first data row and then
+                                            ' added to every row's number, so the gaps between
+                                            ' documents are kept. Example: a sheet number of 1 and an
+                                            ' ERP counter of 57 give an offset of 57, so rows numbered
+                                            ' 1 and 2 are written as 58 and 59.
+                                            newnumerador = daproximonumerodocumento(cParam(0), PeriodoSaProc, Documento) - NumDoc + 1
+                                        End If
+                                        ' newnumerador stays 0 when renumbering is off, so the sheet's
+                                        ' numbers are written unchanged.
+                                        NumDoc = NumDoc + newnumerador
 
-                                    ' Each field is padded to a fixed width. PadLeft and PadRight
-                                    ' never shorten a string, so a value longer than its width
-                                    ' pushes every later field out of position.
-                                    cLinha = TipoLancamento.PadRight(1)
-                                    cLinha &= ExecutadoAuto.PadRight(1)
-                                    cLinha &= PermitirAcertos.PadRight(1)
-                                    cLinha &= TipoDoc.PadRight(1)
-                                    cLinha &= TipoMov.PadRight(1)
-                                    ' Day and month go here as two digits each, and the four-digit
-                                    ' year is written further along the record.
-                                    cLinha &= DataDoc.Day.ToString.PadLeft(2, "0")
-                                    cLinha &= DataDoc.Month.ToString.PadLeft(2, "0")
-                                    cLinha &= Conta.PadRight(20)
-                                    cLinha &= Diario.PadLeft(5)
-                                    cLinha &= NumDiario.ToString.PadLeft(10)
-                                    cLinha &= Documento.PadLeft(5)
-                                    cLinha &= NumDoc.ToString.PadLeft(10)
-                                    cLinha &= Descricao.PadRight(50)
-                                    ' Always two decimals, with "." as the separator and no
-                                    ' grouping, right-aligned in 18 characters. For example,
-                                    ' 1234.5 becomes "1234.50" and -100 becomes "-100.00".
-                                    cLinha &= cdecValor.ToString("0.00", binFormatoDecNum).PadLeft(18)
-                                    cLinha &= cstrNatureza.PadRight(1)
-                                    cLinha &= cstrIdMovLC.PadRight(12)
-                                    cLinha &= CodPostalDest.PadRight(1)
-                                    cLinha &= CodEmbarqDest.PadRight(10)
-                                    cLinha &= PortoEspecifDest.PadRight(20)
-                                    cLinha &= CentroCustos.PadRight(5)
-                                    cLinha &= LocalDestino.PadRight(15)
-                                    cLinha &= Rubrica.PadLeft(9)
-                                    cLinha &= VA_ISN.PadRight(1)
-                                    cLinha &= Controlo.PadRight(1)
-                                    cLinha &= Cabimento.PadLeft(15)
-                                    cLinha &= Sigla.PadRight(1)
-                                    cLinha &= SubNum.PadLeft(2)
-                                    cLinha &= TipoPeriodo.PadRight(1)
-                                    cLinha &= DataDoc.Year.ToString.PadLeft(4)
-                                    cLinha &= Moeda.PadLeft(3)
-                                    cLinha &= Cambio.PadLeft(18)
-                                    cLinha &= CambioBase.PadLeft(18)
-                                    cLinha &= CambioAlternativo.PadLeft(18)
-                                    cLinha &= Arredondamento.PadRight(1)
-                                    cLinha &= MovReflexo.PadRight(1)
-                                    cLinha &= cNumDocPF.PadLeft(10)
-                                    cLinha &= cNumDocInterno.PadLeft(7)
-                                    cLinha &= cLoadDssCategoria.PadLeft(3)
-                                    cLinha &= cclpLocal.PadLeft(8)
-                                    cLinha &= cLoadDssIdDoc.PadLeft(20)
-                                    cLinha &= cLoadDssDesc.PadLeft(50)
-                                    cLinha &= cLoadFileName.PadLeft(35)
-                                    cLinha &= cLoadDssFatGlobal.PadRight(1)
-                                    cLinha &= cLoadDssCtaPassagem.PadLeft(5)
-                                    cLinha &= cLoadDssNTran.PadRight(1)
-                                    cLinha &= cLoadDssCtaDocFin.PadLeft(5)
-                                    cLinha &= cLoadDssTipoFaseDim.PadLeft(2)
-                                    cLinha &= cLoadDssCodFaseDim.PadLeft(2)
-                                    cLinha &= cLoadDssNumDocExt.PadLeft(20)
-                                    cLinha &= cLoadDssCodFuncDim.PadLeft(15)
-                                    cLinha &= cLoadDssValor.PadLeft(18)
-                                    cLinha &= cLoadDssRefInt.PadLeft(40)
-                                    cLinha &= cLoadDssObs.PadLeft(100)
-                                    cLinha &= cLoadDssRgsIva.PadLeft(5)
-                                    cLinha &= cLoadDssCodMBEC.PadLeft(30)
-                                    cLinha &= cLoadDssCodPO.PadLeft(3)
-                                    cLinha &= cLoadDssExemploFin.PadLeft(5)
-                                    cLinha &= cLoadDssRefLD.PadLeft(18)
-                                    cLinha &= cLoadDssPisoIC.PadLeft(18)
-                                    cLinha &= cLoadDssTipoDocFin.PadLeft(18)
-                                    cLinha &= cLoadDssLabIdoc.PadLeft(3)
-                                    cLinha &= cLoadDssNumDocFin.PadLeft(1)
-                                    cLinha &= cLoadDssDataDocFin.PadLeft(8)
-                                    cLinha &= cPeriodoImputPF.PadLeft(8)
-                                    cLinha &= cDataFactPF.PadLeft(8)
-                                    cLinha &= cLoadDssNIFEntidade.PadLeft(20)
-                                    cLinha &= cLoadDssNomeEntidade.PadLeft(50)
-                                    cLinha &= cLoadDssPais.PadLeft(2)
-                                    cLinha &= cLoadDssMorada.PadLeft(60)
-                                    cLinha &= cLoadDssCodPostal.PadLeft(6)
-                                    cLinha &= cLoadDssCentroGestao.PadLeft(5)
-                                    cLinha &= cLoadDssValorA.PadLeft(11)
-                                    cLinha &= cLoadDssValorB.PadLeft(11)
-                                    cLinha &= cLoadDssPais2.PadLeft(2)
-                                    cLinha &= cLoadDssNIF2.PadLeft(20)
-                                    cLinha &= cLoadDssNome2.PadLeft(50)
-                                    cLinha &= cLoadDssPais3.PadLeft(2)
-                                    cLinha &= cLoadDssNIF3.PadLeft(20)
-                                    cLinha &= cLoadDssNome3.PadLeft(50)
-                                    cLinha &= cLoadDssTabIndice.PadLeft(2)
-                                    cLinha &= cLoadDssSubindice.PadLeft(1)
-                                    cLinha &= cLoadDssReservado.PadLeft(16)
-                                    file.WriteLine(cLinha)
-                                End If
-                            Next
-                            file.Close()
-                            ' COM references are released so this form does not hold the Excel
-                            ' process open.
+                                        ' Each field is padded to a fixed width. PadLeft and PadRight
+                                        ' never shorten a string, so a value longer than its width
+                                        ' pushes every later field out of position.
+                                        cLinha = TipoLancamento.PadRight(1)
+                                        cLinha &= ExecutadoAuto.PadRight(1)
+                                        cLinha &= PermitirAcertos.PadRight(1)
+                                        cLinha &= TipoDoc.PadRight(1)
+                                        cLinha &= TipoMov.PadRight(1)
+                                        ' Day and month go here as two digits each, and the four-digit
+                                        ' year is written further along the record.
+                                        cLinha &= DataDoc.Day.ToString.PadLeft(2, "0")
+                                        cLinha &= DataDoc.Month.ToString.PadLeft(2, "0")
+                                        cLinha &= Conta.PadRight(20)
+                                        cLinha &= Diario.PadLeft(5)
+                                        cLinha &= NumDiario.ToString.PadLeft(10)
+                                        cLinha &= Documento.PadLeft(5)
+                                        cLinha &= NumDoc.ToString.PadLeft(10)
+                                        cLinha &= Descricao.PadRight(50)
+                                        ' Always two decimals, with "." as the separator and no
+                                        ' grouping, right-aligned in 18 characters. For example,
+                                        ' 1234.5 becomes "1234.50" and -100 becomes "-100.00".
+                                        cLinha &= cdecValor.ToString("0.00", binFormatoDecNum).PadLeft(18)
+                                        cLinha &= cstrNatureza.PadRight(1)
+                                        cLinha &= cstrIdMovLC.PadRight(12)
+                                        cLinha &= CodPostalDest.PadRight(1)
+                                        cLinha &= CodEmbarqDest.PadRight(10)
+                                        cLinha &= PortoEspecifDest.PadRight(20)
+                                        cLinha &= CentroCustos.PadRight(5)
+                                        cLinha &= LocalDestino.PadRight(15)
+                                        cLinha &= Rubrica.PadLeft(9)
+                                        cLinha &= VA_ISN.PadRight(1)
+                                        cLinha &= Controlo.PadRight(1)
+                                        cLinha &= Cabimento.PadLeft(15)
+                                        cLinha &= Sigla.PadRight(1)
+                                        cLinha &= SubNum.PadLeft(2)
+                                        cLinha &= TipoPeriodo.PadRight(1)
+                                        cLinha &= DataDoc.Year.ToString.PadLeft(4)
+                                        cLinha &= Moeda.PadLeft(3)
+                                        cLinha &= Cambio.PadLeft(18)
+                                        cLinha &= CambioBase.PadLeft(18)
+                                        cLinha &= CambioAlternativo.PadLeft(18)
+                                        cLinha &= Arredondamento.PadRight(1)
+                                        cLinha &= MovReflexo.PadRight(1)
+                                        cLinha &= cNumDocPF.PadLeft(10)
+                                        cLinha &= cNumDocInterno.PadLeft(7)
+                                        cLinha &= cLoadDssCategoria.PadLeft(3)
+                                        cLinha &= cclpLocal.PadLeft(8)
+                                        cLinha &= cLoadDssIdDoc.PadLeft(20)
+                                        cLinha &= cLoadDssDesc.PadLeft(50)
+                                        cLinha &= cLoadFileName.PadLeft(35)
+                                        cLinha &= cLoadDssFatGlobal.PadRight(1)
+                                        cLinha &= cLoadDssCtaPassagem.PadLeft(5)
+                                        cLinha &= cLoadDssNTran.PadRight(1)
+                                        cLinha &= cLoadDssCtaDocFin.PadLeft(5)
+                                        cLinha &= cLoadDssTipoFaseDim.PadLeft(2)
+                                        cLinha &= cLoadDssCodFaseDim.PadLeft(2)
+                                        cLinha &= cLoadDssNumDocExt.PadLeft(20)
+                                        cLinha &= cLoadDssCodFuncDim.PadLeft(15)
+                                        cLinha &= cLoadDssValor.PadLeft(18)
+                                        cLinha &= cLoadDssRefInt.PadLeft(40)
+                                        cLinha &= cLoadDssObs.PadLeft(100)
+                                        cLinha &= cLoadDssRgsIva.PadLeft(5)
+                                        cLinha &= cLoadDssCodMBEC.PadLeft(30)
+                                        cLinha &= cLoadDssCodPO.PadLeft(3)
+                                        cLinha &= cLoadDssExemploFin.PadLeft(5)
+                                        cLinha &= cLoadDssRefLD.PadLeft(18)
+                                        cLinha &= cLoadDssPisoIC.PadLeft(18)
+                                        cLinha &= cLoadDssTipoDocFin.PadLeft(18)
+                                        cLinha &= cLoadDssLabIdoc.PadLeft(3)
+                                        cLinha &= cLoadDssNumDocFin.PadLeft(1)
+                                        cLinha &= cLoadDssDataDocFin.PadLeft(8)
+                                        cLinha &= cPeriodoImputPF.PadLeft(8)
+                                        cLinha &= cDataFactPF.PadLeft(8)
+                                        cLinha &= cLoadDssNIFEntidade.PadLeft(20)
+                                        cLinha &= cLoadDssNomeEntidade.PadLeft(50)
+                                        cLinha &= cLoadDssPais.PadLeft(2)
+                                        cLinha &= cLoadDssMorada.PadLeft(60)
+                                        cLinha &= cLoadDssCodPostal.PadLeft(6)
+                                        cLinha &= cLoadDssCentroGestao.PadLeft(5)
+                                        cLinha &= cLoadDssValorA.PadLeft(11)
+                                        cLinha &= cLoadDssValorB.PadLeft(11)
+                                        cLinha &= cLoadDssPais2.PadLeft(2)
+                                        cLinha &= cLoadDssNIF2.PadLeft(20)
+                                        cLinha &= cLoadDssNome2.PadLeft(50)
+                                        cLinha &= cLoadDssPais3.PadLeft(2)
+                                        cLinha &= cLoadDssNIF3.PadLeft(20)
+                                        cLinha &= cLoadDssNome3.PadLeft(50)
+                                        cLinha &= cLoadDssTabIndice.PadLeft(2)
+                                        cLinha &= cLoadDssSubindice.PadLeft(1)
+                                        cLinha &= cLoadDssReservado.PadLeft(16)
+                                        file.WriteLine(cLinha)
+                                    End If
+                                Next
+                            Catch
+                                xlBook.Close()
+                                Throw
+                            Finally
+                                file.Close()
+                            End Try
+                            ' COM references are released once they are no longer needed; the
+                            ' Excel process itself ends when the form closes.
                             releaseObject(xlSheet)
+                            Common.Messages("Ficheiro gerado com sucesso!!!", "I")
                         Else
                             Common.Messages("Tem de seleccionar uma folha válida!!!", "I")
                         End If
                         xlBook.Close()
-                        xlApp.Quit()
                         releaseObject(xlBook)
-                        Common.Messages("Ficheiro gerado com sucesso!!!", "I")
                     Else
                         Common.Messages("Tem de seleccionar uma folha válida!!!", "I")
                     End If
@@ -416,7 +421,6 @@ Public Class F_XLSAccount
                 ' xlWorkbookNormal is the .xls format, which matches the extension.
                 xlBook.SaveAs(TB_FolderNameTXT.Text & "\ModelodeDados.xls", Excel.XlFileFormat.xlWorkbookNormal, m, m, m, m, Excel.XlSaveAsAccessMode.xlExclusive, m, m, m, m, m)
                 xlBook.Close(True, m, m)
-                xlApp.Quit()
                 releaseObject(xlSheet)
                 releaseObject(xlBook)
                 Common.Messages("Modelo gerado com sucesso!!!", "I")
@@ -476,6 +480,7 @@ Public Class F_XLSAccount
     End Sub
 
     Private Sub F_XLSAccount_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
+        xlApp.Quit()
         releaseObject(xlApp)
     End Sub
     Public Sub CarregaParametros()
@@ -600,8 +605,11 @@ Public Class F_XLSAccount
             myReader.Close()
             ConnStr.Close()
         Catch ex As Exception
-            ' On any database error the result is also 0.
+            ' A database error stops the conversion, so no wrong numbers are written.
             Common.Messages(" **** ERRO: ao carregar o proximo numero do documento no ERP **** - " & ex.ToString, "A")
+            Throw
+        Finally
+            ConnStr.Close()
         End Try
         Return nextnumdoc
     End Function
@@ -632,6 +640,8 @@ Public Class F_XLSAccount
             ConnStr.Close()
         Catch ex As Exception
             Common.Messages(" **** ERRO: ao carregar a lista de empresas do ERP **** - " & ex.ToString, "A")
+        Finally
+            ConnStr.Close()
         End Try
     End Sub
 

@@ -18,7 +18,8 @@ Public Module Fixtures
     End Function
 
     ''' <summary>
-    ''' Writes the header row and the given rows to Folha1 of an .xls; dates get a date format.
+    ''' Writes the header row and the given rows to Folha1 of an .xls; dates get a date format and
+    ''' Nothing leaves a blank cell.
     ''' </summary>
     Public Function Journal(ParamArray rows As Object()()) As String
         Dim book As New NPOI.HSSF.UserModel.HSSFWorkbook
@@ -35,7 +36,7 @@ Public Module Fixtures
                     cell.CellStyle = dateStyle
                 ElseIf TypeOf all(r)(c) Is String Then
                     cell.SetCellValue(CStr(all(r)(c)))
-                Else
+                ElseIf all(r)(c) IsNot Nothing Then
                     cell.SetCellValue(CDbl(all(r)(c)))
                 End If
             Next

@@ -46,6 +46,23 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub ProcessTakesBlankCellsAndAHeaderOnlySheet()
+        Dim form = NewForm()
+        Answer(Sub() form.Show())
+        form.TB_FileNameXLS.Text = Journal()
+        form.TB_FolderNameTXT.Text = Directory.CreateDirectory("cabecalho").FullName
+        Assert.Equal("Ficheiro gerado com sucesso!!!", Answer(Sub() form.B_Conveter.PerformClick()).Last())
+        Assert.Equal({"CBLLP09.00", "", "", "", ""}, Written("cabecalho"))
+
+        form.TB_FileNameXLS.Text = Journal(Row(1, "212"), {Nothing, Nothing, Nothing, -1, Nothing, 2, Nothing, 10, Nothing})
+        form.TB_FolderNameTXT.Text = Directory.CreateDirectory("brancos").FullName
+        Assert.Equal("Ficheiro gerado com sucesso!!!", Answer(Sub() form.B_Conveter.PerformClick()).Last())
+        Dim lines = Written("brancos")
+        Assert.Equal(7, lines.Length)
+        Assert.StartsWith("NNNFL0101" & "".PadRight(20) & "".PadLeft(5) & "-1".PadLeft(10) & "".PadLeft(5) & "2".PadLeft(10) & "".PadRight(50) & "10.00".PadLeft(18) & " ", lines(6))
+    End Sub
+
+    <Fact>
     Public Sub ProcessChecksTheFileTheFolderAndTheSheet()
         Dim form = NewForm()
         Answer(Sub() form.Show())

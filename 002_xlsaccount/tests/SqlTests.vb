@@ -53,5 +53,12 @@ Public Class SqlTests
         form.TB_FolderNameTXT.Text = Directory.CreateDirectory("sem").FullName
         Assert.Contains(" Não encontrei o documento definido!!!", Answer(Sub() form.B_Conveter.PerformClick()))
         Assert.Equal({"1", "2"}, Written("sem").Skip(5).Select(Function(r) r.Substring(49, 10).Trim()))
+
+        form.CB_Empresas.SelectedIndex = 1
+        form.TB_FolderNameTXT.Text = Directory.CreateDirectory("falha").FullName
+        Dim texts = Answer(Sub() form.B_Conveter.PerformClick())
+        Assert.StartsWith(" **** ERRO: ao carregar o proximo numero do documento no ERP **** - ", texts(1))
+        Assert.DoesNotContain("Ficheiro gerado com sucesso!!!", texts)
+        Assert.Empty(Written("falha").Skip(5))
     End Sub
 End Class

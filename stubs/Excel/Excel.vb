@@ -12,12 +12,23 @@ Public Enum XlSaveAsAccessMode
 End Enum
 
 Public Class ApplicationClass
-    Public ReadOnly Property Workbooks As New Workbooks
+    Private ReadOnly books As New Workbooks
+    Private ended As Boolean
 
     ''' <summary>
-    ''' The workbooks live in this process, so there is no Excel process to end.
+    ''' As with Excel, an instance that has quit can no longer open or add workbooks.
     ''' </summary>
+    Public ReadOnly Property Workbooks As Workbooks
+        Get
+            If ended Then
+                Throw New InvalidOperationException("This Excel instance has quit.")
+            End If
+            Return books
+        End Get
+    End Property
+
     Public Sub Quit()
+        ended = True
     End Sub
 End Class
 
