@@ -45,17 +45,15 @@ Public Class Funcoes
         Return regvalue
     End Function
 
-    Public Sub Pause(ByVal dblSecs As Integer)
+    Public Sub Pause(ByVal intSecs As Integer)
 
         Try
             Dim dtCurrent As DateTime
             Dim dtFuture As DateTime
 
             dtCurrent = Now
-            dtCurrent.AddSeconds(1 / 86400)
-            dtCurrent = Now
             dtCurrent = dtCurrent.AddSeconds(1 / 86400)
-            dtFuture = dtCurrent.AddSeconds(dblSecs)
+            dtFuture = dtCurrent.AddSeconds(intSecs)
 
             Do While Now <= dtFuture
             Loop
@@ -166,7 +164,6 @@ Public Class Funcoes
 
         If File.Exists(app_path & pasta & ficheiro) Then
             Dim s1 As New System.IO.StreamReader(app_path & pasta & ficheiro)
-            Dim linha As String = ""
             result = s1.ReadToEnd
             s1.Close()
         End If
@@ -504,8 +501,6 @@ Public Class Funcoes
         Dim result As Integer = 0
         Try
 
-            Dim sw As New StringWriter()
-            Dim sr As New StringReader(sw.ToString())
             Dim HTMLdoc As Document = New Document(PageSize.A4, 10.0F, 10.0F, 10.0F, 0.0F)
             Dim htmlWorker As New iTextSharp.text.html.simpleparser.HTMLWorker(HTMLdoc)
             Dim input1 As TextReader = New StringReader(html)
@@ -527,8 +522,6 @@ Public Class Funcoes
         Dim result As Integer = 0
         Try
 
-            Dim sw As New StringWriter()
-            Dim sr As New StringReader(sw.ToString())
             Dim HTMLdoc As Document = New Document(PageSize.A4, 10.0F, 10.0F, 10.0F, 0.0F)
             Dim htmlWorker As New iTextSharp.text.html.simpleparser.HTMLWorker(HTMLdoc)
             If nPaginas > 0 Then
