@@ -16,7 +16,7 @@ Public Class F_XLSAccount
     Public Common As New Common.Funcoes
     Public app_path As String = System.Environment.CurrentDirectory
     Public ConnectionString As String = ""
-    Public ConnStr As New SqlConnection(ConnectionString)
+    Public Connection As New SqlConnection(ConnectionString)
     Private Sub B_Conveter_Click(sender As Object, e As EventArgs) Handles B_Conveter.Click
         Try
             Dim Passou_Num_Limite As Boolean = False
@@ -530,7 +530,7 @@ Public Class F_XLSAccount
                 Common.Messages("Licença não validada!", "E")
             End If
         Catch ex As Exception
-            Common.Messages("Falha na validação da licenca com o erro:" & vbCrLf & DirectCast(ex, Exception).Message, "E")
+            Common.Messages("Falha na validação da licenca com o erro:" & vbCrLf & ex.Message, "E")
         End Try
 
     End Sub
@@ -558,18 +558,18 @@ Public Class F_XLSAccount
         If checksqlresult.Length = 0 Then
             Common.Messages("Validação da ligação ao sql com sucesso!", "I")
         Else
-            Common.Messages("Falha na validação da ligação ao sql com o erro:" & vbCrLf & DirectCast(checksqlresult, String), "E")
+            Common.Messages("Falha na validação da ligação ao sql com o erro:" & vbCrLf & checksqlresult, "E")
         End If
     End Sub
     Private Function checksql() As String
         Dim msgerro As String = ""
         Try
             loadconnstrsql()
-            ConnStr = New SqlConnection(ConnectionString)
-            ConnStr.Open()
-            ConnStr.Close()
+            Connection = New SqlConnection(ConnectionString)
+            Connection.Open()
+            Connection.Close()
         Catch ex As Exception
-            msgerro = DirectCast(ex, Exception).Message
+            msgerro = ex.Message
         End Try
         Return msgerro
     End Function
@@ -577,7 +577,7 @@ Public Class F_XLSAccount
     Private Function daproximonumerodocumento(ByVal empresa As String, ByVal ano As String, ByVal documento As String) As Integer
         ' Uses ConnectionString as last built by loadconnstrsql, on load or by the SQL check, not
         ' the current contents of the text boxes.
-        ConnStr = New SqlConnection(ConnectionString)
+        Connection = New SqlConnection(ConnectionString)
         Dim nextnumdoc = 0
         Dim cmd As New SqlCommand
         ' Database names cannot be passed as parameters. The company code is trimmed, because the
@@ -587,10 +587,10 @@ Public Class F_XLSAccount
         cmd.Parameters.AddWithValue("@ano", If(ano, ""))
         cmd.Parameters.AddWithValue("@documento", If(documento, ""))
         cmd.CommandType = CommandType.Text
-        cmd.Connection = ConnStr
+        cmd.Connection = Connection
 
         Try
-            ConnStr.Open()
+            Connection.Open()
             Dim myReader As SqlDataReader = cmd.ExecuteReader()
             If myReader.HasRows Then
                 ' If more than one row matches, the last one read wins.
@@ -603,26 +603,26 @@ Public Class F_XLSAccount
                 Common.Messages(" Não encontrei o documento definido!!!", "A")
             End If
             myReader.Close()
-            ConnStr.Close()
+            Connection.Close()
         Catch ex As Exception
             ' A database error stops the conversion, so no wrong numbers are written.
             Common.Messages(" **** ERRO: ao carregar o proximo numero do documento no ERP **** - " & ex.ToString, "A")
             Throw
         Finally
-            ConnStr.Close()
+            Connection.Close()
         End Try
         Return nextnumdoc
     End Function
 
     Public Sub carregalistadeempresas()
-        ConnStr = New SqlConnection(ConnectionString)
+        Connection = New SqlConnection(ConnectionString)
         Dim cmd As New SqlCommand
         cmd.CommandText = "select codigo, idnome from priempre.dbo.empresas"
         cmd.CommandType = CommandType.Text
-        cmd.Connection = ConnStr
+        cmd.Connection = Connection
 
         Try
-            ConnStr.Open()
+            Connection.Open()
             Dim myReader As SqlDataReader = cmd.ExecuteReader()
             If myReader.HasRows Then
                 While myReader.Read()
@@ -637,11 +637,11 @@ Public Class F_XLSAccount
                 Common.Messages(" Não encontrei a lista de empresas para carregar!!!", "A")
             End If
             myReader.Close()
-            ConnStr.Close()
+            Connection.Close()
         Catch ex As Exception
             Common.Messages(" **** ERRO: ao carregar a lista de empresas do ERP **** - " & ex.ToString, "A")
         Finally
-            ConnStr.Close()
+            Connection.Close()
         End Try
     End Sub
 
