@@ -603,7 +603,6 @@ Public Class F_XLSAccount
                 Common.Messages(" Não encontrei o documento definido!!!", "A")
             End If
             myReader.Close()
-            Connection.Close()
         Catch ex As Exception
             ' A database error stops the conversion, so no wrong numbers are written.
             Common.Messages(" **** ERRO: ao carregar o proximo numero do documento no ERP **** - " & ex.ToString, "A")
@@ -637,7 +636,6 @@ Public Class F_XLSAccount
                 Common.Messages(" Não encontrei a lista de empresas para carregar!!!", "A")
             End If
             myReader.Close()
-            Connection.Close()
         Catch ex As Exception
             Common.Messages(" **** ERRO: ao carregar a lista de empresas do ERP **** - " & ex.ToString, "A")
         Finally
